@@ -319,7 +319,7 @@ Module Extensions
     ''' No placeholder here: an empty array fails to parse, and Nothing fails when the stream is
     ''' created.
     ''' </summary>
-    <Exstension()> _
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function ToQueryable(ByVal xmlByteArray As Byte()) As IQueryable(Of XElement)
 
         Try

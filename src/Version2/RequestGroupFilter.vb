@@ -46,7 +46,7 @@ Public Class RequestGroupFilter : Inherits AProcessor
                 _nextStepQueue.Add(New PackageFilter(_requestPackage, request.RequestQuery.AsQueryable))
 
                 ' This portion processes all the child elements.
-                For Each filter In _nextStepQueue
+                For Each filter As AProcessor In _nextStepQueue
                     ' Filters run in the order queued, all writing to the same package:
                     ' requesting, receiving and submitting parties, then packages.
                     filter.Process()
