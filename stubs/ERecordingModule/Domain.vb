@@ -117,7 +117,7 @@ Namespace ERecordingModule.Domain
         Public Property PriaFeeInputs As List(Of IDocumentFeeInput) Implements IERecordDocument.PriaFeeInputs
         Public Property RecordingEndorsement As IRecordingEndorsement Implements IERecordDocument.RecordingEndorsement
         Public Property EmbeddedFile As IEmbeddedFile Implements IERecordDocument.EmbeddedFile
-        Public Property Taxes As New DocumentTaxes Implements IERecordDocument.Taxes
+        Public Property Taxes As DocumentTaxes Implements IERecordDocument.Taxes
     End Class
 
     ''' <summary>
