@@ -64,6 +64,16 @@ Public Class ConversionTests
     End Sub
 
     <Fact>
+    Public Sub ReadsANonNumericReceivingPartyIdentifierAsZero()
+        Dim requestGroup = Requests.RequestGroup()
+        requestGroup.<RECEIVING_PARTY>.Single().SetAttributeValue("_Identifier", "R-27")
+        Dim request = Convert(requestGroup)
+
+        Assert.Equal(0, request.ReceivingParty.Id)
+        Assert.Equal(2, request.DocumentCount)
+    End Sub
+
+    <Fact>
     Public Sub ReportsAMissingRequestGroup()
         Dim request As New ERequestPackage
         Dim filter As New RequestGroupFilter(request, Nothing)
@@ -87,6 +97,7 @@ Public Class ConversionTests
     <InlineData("PRIA_DOCUMENT", "_Code", Nothing, "This packages document must have a intsrument/document type.", 0)>
     <InlineData("PRIA_DOCUMENT", "_Code", "XYZ", "The Instrument type XYZ does not exist.", 2)>
     <InlineData("PRIA_DOCUMENT", "RecordableDocumentSequenceIdentifier", Nothing, "This packages document must have a RecordableDocumentSequenceIdentifier.", 0)>
+    <InlineData("PRIA_DOCUMENT", "RecordableDocumentSequenceIdentifier", "two", "This packages document must have a RecordableDocumentSequenceIdentifier.", 0)>
     <InlineData("PRIA_DOCUMENT", "RecordableDocumentSequenceIdentifier", "1", "The RecordableDocumentSequenceIdentifier value must be unique for each document.", 0)>
     <InlineData("EMBEDDED_FILE", Nothing, Nothing, "This Package must have an embedded file.", 0)>
     <InlineData("DOCUMENT", Nothing, Nothing, "The Package is missing the embedded document image file (Encoded value).", 0)>

@@ -59,9 +59,9 @@ Namespace Version2
                             HandleError(New Exception(String.Format("The Instrument type {0} does not exist.", document.Document.InstrumentCode)), document.Document.Sequence)
                         End If
                         Dim tmpDoc As IERecordDocument = document.Document
-                        ' A missing or duplicate sequence is reported, and the document is still
-                        ' added without taking that number.
-                        retRecords = document.Sequence Is Nothing
+                        ' A missing, non-numeric or duplicate sequence is reported, and the
+                        ' document is still added without taking that number.
+                        retRecords = Not document.Sequence.IsInteger()
                         If retRecords Then
                             HandleError(New Exception("This packages document must have a RecordableDocumentSequenceIdentifier."))
                         Else

@@ -28,7 +28,7 @@ Namespace Version2
             Dim parties As IQueryable(Of ReceivingParty) = From xml In _xmlElement
                 Select New ReceivingParty() With
                 {
-            .Id = CInt(xml.@_Identifier.RemoveCR(" ")),
+            .Id = xml.@_Identifier.RemoveCR(" ").ToInteger(),
             .UnparsedName = xml.@_Name.RemoveCR(" "),
             .Location = xml.ConvertToLocation()
                 }
