@@ -67,6 +67,7 @@ Public Class EmbeddedDocumentFilter
                 For Each itm As IEmbeddedDocument In _embeddedFile.DocumentImages
                     itm.ePackageId = _requestPackage.ePackageId
                 Next
+                foundImages = New List(Of IEmbeddedDocument)
             End If
             Dim helperImages = From img In foundImages Where img.DocumentType = TypeDefinition.EmbeddedDocumentType.NonRecording
             If helperImages.Count > 0 Then
