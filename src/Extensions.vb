@@ -108,7 +108,7 @@ Module Extensions
         ' amount becomes 0.
         Dim convertedFee = value.<_RECORDING_FEE>.Select(Function(f) New RecordingFee() With {
             .Amount = f.@RecordingEndorsementFeeAmount.RemoveCR("").ToDecimal(),
-            .Name = RemoveCR(f.@RecordingEndorsementFeeDescriptio)
+            .Name = RemoveCR(f.@RecordingEndorsementFeeDescription)
         })
 
         For Each fee In convertedFee
