@@ -43,6 +43,16 @@ Public Class ResponseTests
     End Sub
 
     <Fact>
+    Public Sub BuildsAnEmbeddedFileWithItsQueuedSteps()
+        Dim request = Convert(RequestGroup())
+        Dim response As New EResponsePackage With {.OriginalRequest = request, .ResponseType = ResponseType.PRIA_DOCUMENT_TYPE_LIST}
+        Dim builder As New EmbeddedFileBuilder(response, request, request.Package.Documents(0).EmbeddedFile)
+        builder.QueuedSteps.Add(New DocumentTypesBuilder(response, request))
+
+        Assert.Equal({"DOCUMENT", "DOCUMENT", "PRIA_RESPONSE"}, builder.Build().Elements.Select(Function(e) e.Name.LocalName))
+    End Sub
+
+    <Fact>
     Public Sub BuildsTheSubmissionsList()
         Dim response = Respond(Convert(RequestGroup()), ResponseType.PRIA_SUBMISSIONS_LIST)
 

@@ -28,6 +28,7 @@ Public Class EmbeddedFileBuilder
                                   _DocumentNonRecordableIndicator=<%= If(embeddedDocument.NonRecordable, "Y", "N") %>
                                   ><%= embeddedDocument.EncodedFile %></DOCUMENT> 
                    %>
+                   <%= From builder In list.AsQueryable %>
                </EMBEDDED_FILE>
 
     End Function
