@@ -4,24 +4,21 @@ Namespace Version2
 Public Class EmbeddedFileBuilder
     Inherits ABuilder
 
-    Private _document As ERecordingModule.IEmbeddedFile
+    Private _embeddedFile As ERecordingModule.IEmbeddedFile
     Public Overrides Function Build() As System.Xml.Linq.XElement
-        Dim ed = _document
-        Dim eds = _document.DocumentImages
-
         Dim list As List(Of XElement) = New List(Of XElement)
         For Each builder As IBuilder In Me.QueuedSteps
             list.Add(builder.Build())
         Next
 
         Return <EMBEDDED_FILE
-                   ID=<%= ed.Id %>
-                   EmbeddedFileType=<%= ed.FileType %>
-                   EmbeddedFileName=<%= ed.FileName %>
-                   FileEncodingType=<%= ed.EncodingType %>
-                   FileDescription=<%= ed.Description %>>
+                   ID=<%= _embeddedFile.Id %>
+                   EmbeddedFileType=<%= _embeddedFile.FileType %>
+                   EmbeddedFileName=<%= _embeddedFile.FileName %>
+                   FileEncodingType=<%= _embeddedFile.EncodingType %>
+                   FileDescription=<%= _embeddedFile.Description %>>
 
-                   <%= From embeddedDocument In eds.AsQueryable
+                   <%= From embeddedDocument In _embeddedFile.DocumentImages.AsQueryable
                        Select <DOCUMENT
                                   _Code=<%= embeddedDocument.InstrumentCode %>
                                   RecordableDocumentType=<%= embeddedDocument.InstrumentName %>
@@ -33,9 +30,9 @@ Public Class EmbeddedFileBuilder
 
     End Function
 
-    Public Sub New(package As ERecordingModule.IResponsePackage, originalPackage As ERecordingModule.IRequestPackage, document As ERecordingModule.IEmbeddedFile)
+    Public Sub New(package As ERecordingModule.IResponsePackage, originalPackage As ERecordingModule.IRequestPackage, embeddedFile As ERecordingModule.IEmbeddedFile)
         MyBase.New(package, originalPackage)
-        Me._document = document
+        Me._embeddedFile = embeddedFile
     End Sub
 End Class
 
