@@ -21,7 +21,7 @@ Namespace Version2
                                           <RESPONSE_DATA>
                                               <PRIA_RESPONSE _Type=<%= ResponsePackage.ResponseType.ToString() %>>
                                                   <PACKAGE _Identifier=<%= OriginalRequest.PackageNumber %>>
-                                                      <%= stepList.AsQueryable.Select(Function(builder) builder) %>
+                                                      <%= stepList %>
                                                   </PACKAGE>
                                               </PRIA_RESPONSE>
                                           </RESPONSE_DATA>

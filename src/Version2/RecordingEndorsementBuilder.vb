@@ -31,7 +31,7 @@ Namespace Version2
                                               _Volume=<%= If(String.IsNullOrEmpty(_recEndorsement.Volume), Nothing, _recEndorsement.Volume) %>
                                               _RecordedDateTime=<%= _recEndorsement.DateTimeRecordedText %>>
                                               <%= IIf(Not String.IsNullOrEmpty(_recEndorsement.VolumePage), New XElement("_VOLUME_PAGE", New XAttribute("_NumberIdentifier", _recEndorsement.VolumePage)), String.Empty) %>
-                                              <%= docList.AsQueryable.Select(Function(builder) builder) %>
+                                              <%= docList %>
                                           </RECORDING_ENDORSEMENT>
                 Return element
             Catch ex As Exception

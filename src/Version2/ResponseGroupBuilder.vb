@@ -140,7 +140,7 @@ Namespace Version2
             Next
 
             ' The PRIA version attribute is fixed at 2.4.1.
-            Dim responseGroup As XElement = <RESPONSE_GROUP PRIAVersionIdentifier="2.4.1"><%= stepList.AsQueryable.Select(Function(builder) builder) %></RESPONSE_GROUP>
+            Dim responseGroup As XElement = <RESPONSE_GROUP PRIAVersionIdentifier="2.4.1"><%= stepList %></RESPONSE_GROUP>
             Return responseGroup
         End Function
 

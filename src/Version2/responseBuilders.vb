@@ -18,14 +18,14 @@ Public Class EmbeddedFileBuilder
                    FileEncodingType=<%= _embeddedFile.EncodingType %>
                    FileDescription=<%= _embeddedFile.Description %>>
 
-                   <%= From embeddedDocument In _embeddedFile.DocumentImages.AsQueryable
+                   <%= From embeddedDocument In _embeddedFile.DocumentImages
                        Select <DOCUMENT
                                   _Code=<%= embeddedDocument.InstrumentCode %>
                                   RecordableDocumentType=<%= embeddedDocument.InstrumentName %>
                                   _DocumentNonRecordableIndicator=<%= If(embeddedDocument.NonRecordable, "Y", "N") %>
                                   ><%= embeddedDocument.EncodedFile %></DOCUMENT> 
                    %>
-                   <%= From builder In list.AsQueryable %>
+                   <%= list %>
                </EMBEDDED_FILE>
 
     End Function
@@ -42,13 +42,11 @@ Public Class DocumentBuilder
     Private _document As ERecordingModule.IERecordDocument
     Public Overrides Function Build() As System.Xml.Linq.XElement
         Dim list As List(Of XElement) = New List(Of XElement)
-        Dim rejection As XElement
         ' Rejection reasons come from the whole request's status, not from this document. Every
         ' document therefore lists the same ones, ahead of the queued steps' output.
         For Each err As ERecordingModule.IRecordingError In Me.OriginalRequest.Status.Errors
             If err.IsRejection Then
-                rejection = <REJECTION_REASON><%= err.Message %></REJECTION_REASON>
-                list.Add(rejection)
+                list.Add(<REJECTION_REASON><%= err.Message %></REJECTION_REASON>)
             End If
         Next
 
@@ -57,7 +55,7 @@ Public Class DocumentBuilder
         Next
 
         Return <PRIA_DOCUMENT _Code=<%= Me._document.InstrumentCode %>>
-                   <%= From builder In list.AsQueryable %>
+                   <%= list %>
                </PRIA_DOCUMENT>
     End Function
 
@@ -129,7 +127,7 @@ Public Class RecordingFeesBuilder
         End If
 
         Return <_FEES _ID=<%= _recEndorsement.ReceiptNumber %> _TotalAmount=<%= total %>>
-                   <%= From f In ls.AsQueryable %>
+                   <%= ls %>
                </_FEES>
     End Function
 
@@ -156,7 +154,7 @@ Public Class DocumentTypesBuilder
 
         Return <PRIA_RESPONSE
                    _Type=<%= Me.ResponsePackage.ResponseType.ToString %>>
-                   <%= From builder In ls.AsQueryable %>
+                   <%= ls %>
                </PRIA_RESPONSE>
 
     End Function
@@ -194,7 +192,7 @@ Public Class ErrorStatusBuilder
         End If
 
         Return <STATUS _Description=<%= Me.OriginalRequest.Status.Description %>>
-                   <%= From e In Me.OriginalRequest.Status.Errors.AsQueryable
+                   <%= From e In Me.OriginalRequest.Status.Errors
                        Select <RECORDING_ERROR
                                   _Description=<%= e.Message %>
                                   _TypeOtherDescription=<%= e.PRIADocumentIndex %>
