@@ -45,7 +45,6 @@ Namespace Version2
                 ' this package's input.
                 Dim usedSequences = New List(Of Integer)
                 For Each document In documents
-                    Dim pkg As IQueryable(Of IERecordDocument) = _requestPackage.Package.Documents.AsQueryable
                     ' A document with no instrument code is reported and never added to the
                     ' package.
                     retRecords = Not String.IsNullOrEmpty(document.Document.InstrumentCode)
@@ -55,7 +54,7 @@ Namespace Version2
                         ' converted and added.
                         retRecords = insttype Is Nothing
                         If retRecords Then
-                            document.Document.Sequence = If(Not String.IsNullOrEmpty(document.Sequence), document.Sequence.ToInteger, "0")
+                            document.Document.Sequence = If(Not String.IsNullOrEmpty(document.Sequence), document.Sequence.ToInteger, 0)
                             HandleError(New Exception(String.Format("The Instrument type {0} does not exist.", document.Document.InstrumentCode)), document.Document.Sequence)
                         End If
                         Dim tmpDoc As IERecordDocument = document.Document

@@ -9,9 +9,9 @@ Public Class PackageFilter
         ' MaxPayment takes the _Amount of the first PAYMENT child only, even when there are
         ' several.
         Dim result = (From xml In _xmlElement
-                      Select New With {.RequestPckge = New Domain.Package() With {.Number = xml.@_Identifier.RemoveCR(" "),
-                                                                                  .Comments = xml.@_Comment.RemoveCR(" "),
-                                                                                  .MaxPayment = xml.<PAYMENT>.@_Amount.RemoveCR(" ").ToNullableDecimal},
+                      Select New With {.Package = New Domain.Package() With {.Number = xml.@_Identifier.RemoveCR(" "),
+                                                                             .Comments = xml.@_Comment.RemoveCR(" "),
+                                                                             .MaxPayment = xml.<PAYMENT>.@_Amount.RemoveCR(" ").ToNullableDecimal},
                                        .DocumentQuery = xml.<PRIA_DOCUMENT>,
                                        .PaymentQuery = xml.<PAYMENT>}
                       )
@@ -19,10 +19,10 @@ Public Class PackageFilter
         ' Only the first package element is used; further ones are ignored.
         If result.Count > 0 Then
             Dim firstResult = result.FirstOrDefault
-            _requestPackage.Package = firstResult.RequestPckge
-            _requestPackage.PackageNumber = firstResult.RequestPckge.Number
-            _requestPackage.Comments = firstResult.RequestPckge.Comments
-            _requestPackage.MaxPayment = firstResult.RequestPckge.MaxPayment
+            _requestPackage.Package = firstResult.Package
+            _requestPackage.PackageNumber = firstResult.Package.Number
+            _requestPackage.Comments = firstResult.Package.Comments
+            _requestPackage.MaxPayment = firstResult.Package.MaxPayment
 
             ' Documents are queued before payments, and the queue runs in that order.
             _nextStepQueue.Add(New DocumentFilter(_requestPackage, firstResult.DocumentQuery.AsQueryable))

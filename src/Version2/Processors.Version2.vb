@@ -60,9 +60,9 @@ Namespace Version2
             If endorsements.Count > 0 Then
 
                 ' Any endorsements after the first are dropped.
-                Dim end1 = endorsements.FirstOrDefault
+                Dim endorsement = endorsements.FirstOrDefault
                 If _document IsNot Nothing Then
-                    _document.RecordingEndorsement = end1
+                    _document.RecordingEndorsement = endorsement
                 Else
                     HandleError(New Exception("The Document object is null."))
                 End If
