@@ -44,7 +44,7 @@ Module Extensions
     Public Function ConvertToParties(ByVal elements As IEnumerable(Of XElement), ByVal type As PartyType) As List(Of IDocumentParty)
         Dim result As New List(Of IDocumentParty)
 
-        Dim partyClass = elements.Select(Function(p) New DocumentParty() With {
+        Dim parties = elements.Select(Function(p) New DocumentParty() With {
             .UparsedName = RemoveCR(p.@_UnparsedName),
             .Id = p.@_ID.RemoveCR("").ToInteger(),
             .FirstName = RemoveCR(p.@_FirstName),
@@ -53,9 +53,9 @@ Module Extensions
             .Location = p.ConvertToLocation()
         })
 
-        For Each classParty In partyClass
-            classParty.Type = type
-            result.Add(classParty)
+        For Each party In parties
+            party.Type = type
+            result.Add(party)
         Next
 
         Return result
@@ -106,12 +106,12 @@ Module Extensions
 
         ' Reads the _RECORDING_FEE children of every element given. A missing or unparseable
         ' amount becomes 0.
-        Dim convertedFee = value.<_RECORDING_FEE>.Select(Function(f) New RecordingFee() With {
+        Dim convertedFees = value.<_RECORDING_FEE>.Select(Function(f) New RecordingFee() With {
             .Amount = f.@RecordingEndorsementFeeAmount.RemoveCR("").ToDecimal(),
             .Name = RemoveCR(f.@RecordingEndorsementFeeDescription)
         })
 
-        For Each fee In convertedFee
+        For Each fee In convertedFees
             result.Add(fee)
         Next
 
@@ -158,8 +158,8 @@ Module Extensions
 
         Dim result As New List(Of IRelatedStamp)
 
-        For Each stamper In relatedStamps
-            result.Add(stamper)
+        For Each stamp In relatedStamps
+            result.Add(stamp)
         Next
 
         Return result
@@ -167,17 +167,17 @@ Module Extensions
 
     <System.Runtime.CompilerServices.Extension()> _
     Public Function ConvertToAssessor(ByVal xmlElement As IEnumerable(Of XElement)) As List(Of IAssessorNumber)
-        Dim assesors = xmlElement.Select(Function(xml) New AssessorNumber() With {
+        Dim assessors = xmlElement.Select(Function(xml) New AssessorNumber() With {
             .Value = xml.@_Identifier
         })
 
         Dim result As New List(Of IAssessorNumber)
 
-        For Each assesor In assesors
+        For Each assessor In assessors
             ' String.Concat with "" turns a missing identifier into "", so absent, blank and "0"
             ' numbers are all dropped.
-            If ((String.Concat(assesor.Value, "").Trim() <> "") And (String.Concat(assesor.Value, "").Trim() <> "0")) Then
-                result.Add(assesor)
+            If ((String.Concat(assessor.Value, "").Trim() <> "") And (String.Concat(assessor.Value, "").Trim() <> "0")) Then
+                result.Add(assessor)
             End If
         Next
 
