@@ -65,10 +65,10 @@ Namespace Version2
                         Dim priaResponseBuilder As New PriaResponseBuilder(ResponsePackage, OriginalRequest)
                         If OriginalRequest.Package IsNot Nothing Then
                             Dim documentService As New Services.DocumentService(Repository.ConnectionInfo)
-                            Dim _MergeEngine As New Domain.BrateNo.DocumentRecordingMerger()
+                            Dim mergeEngine As New Domain.BrateNo.DocumentRecordingMerger()
                             ' Merge runs before the loop reads endorsements and embedded files, so
                             ' whatever it sets on the request is what gets written.
-                            _MergeEngine.Merge(OriginalRequest)
+                            mergeEngine.Merge(OriginalRequest)
 
                             For Each document As IERecordDocument In OriginalRequest.Package.Documents
                                 ' Keeps the endorsement's DocSequence equal to the sequence of the
@@ -85,16 +85,16 @@ Namespace Version2
                                 ' The document ID is looked up by package number and the embedded
                                 ' file's sequence. It is then the only filter for the assessor
                                 ' numbers.
-                                Dim _docID As Integer = documentService.GetDocumentIDForEPackageAndSequence(OriginalRequest.PackageNumber, document.EmbeddedFile.DocumentSequence)
-                                Dim _pNumberCriteria As New BrateNoCommon.Criteria.AssessorNumberCriteria()
-                                _pNumberCriteria.DocumentIDFilters = New List(Of Integer)
-                                _pNumberCriteria.DocumentIDFilters.Add(_docID)
-                                Dim pnumbers As List(Of BrateNoCommon.POCO.AssessorNumber) = documentService.GetAssessorNumbersByDocumentId(_pNumberCriteria)
+                                Dim documentId As Integer = documentService.GetDocumentIDForEPackageAndSequence(OriginalRequest.PackageNumber, document.EmbeddedFile.DocumentSequence)
+                                Dim parcelNumberCriteria As New BrateNoCommon.Criteria.AssessorNumberCriteria()
+                                parcelNumberCriteria.DocumentIDFilters = New List(Of Integer)
+                                parcelNumberCriteria.DocumentIDFilters.Add(documentId)
+                                Dim parcelNumbers As List(Of BrateNoCommon.POCO.AssessorNumber) = documentService.GetAssessorNumbersByDocumentId(parcelNumberCriteria)
 
                                 ' The parcel number element is written only when at least one
                                 ' assessor number is found.
-                                If pnumbers.Any Then
-                                    DocBuilder.QueuedSteps.Add(New Response.ParcelNumberBuilder(ResponsePackage, OriginalRequest, pnumbers))
+                                If parcelNumbers.Any Then
+                                    DocBuilder.QueuedSteps.Add(New Response.ParcelNumberBuilder(ResponsePackage, OriginalRequest, parcelNumbers))
                                 End If
 
                                 priaResponseBuilder.QueuedSteps.Add(DocBuilder)
